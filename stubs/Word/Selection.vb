@@ -1,0 +1,165 @@
+' Stand-in for Microsoft Word, which is not on these machines and has no COM here: the selection
+' of a document and its Find, with only the members this project calls.
+Namespace Word
+
+    ''' <summary>A start and an end in the document's text.</summary>
+    Public Class Selection
+        Friend ReadOnly Document As Document
+        Public Start, [End] As Integer
+        Public ReadOnly Find As New Find(Me)
+
+        Friend Sub New(document As Document)
+            Me.Document = document
+        End Sub
+
+        Public ReadOnly Property Text As String
+            Get
+                Return Document.Text.Substring(Start, [End] - Start)
+            End Get
+        End Property
+
+        Public ReadOnly Property Range As Range
+            Get
+                Return New Range With {.Start = Start, .End = [End]}
+            End Get
+        End Property
+
+        ''' <summary>With wdStory, collapses to the start.</summary>
+        Public Sub HomeKey(Unit As WdUnits)
+            Start = 0
+            [End] = 0
+        End Sub
+
+        ''' <summary>With wdStory, collapses to the end.</summary>
+        Public Sub EndKey(Unit As WdUnits)
+            Start = Document.Text.Length
+            [End] = Start
+        End Sub
+
+        ''' <summary>
+        ''' No page layout here, so a line is a paragraph: goes to the start of the Count-th next one.
+        ''' </summary>
+        Public Function MoveDown(Unit As WdUnits, Count As Integer) As Integer
+            Dim from As Integer = Document.CountStartingBy(Document.Paragraphs, [End]) - 1
+            Dim target As Integer = Math.Min(from + Count, Document.Paragraphs.Count - 1)
+            Start = Document.Paragraphs(target).Start
+            [End] = Start
+            Return target - from
+        End Function
+
+        Public Function MoveRight(Optional Unit As WdUnits = WdUnits.wdCharacter, Optional Count As Integer = 1, Optional Extend As WdMovementType = WdMovementType.wdMove) As Integer
+            Return Move(Unit, Count, Extend, 1)
+        End Function
+
+        Public Function MoveLeft(Optional Unit As WdUnits = WdUnits.wdCharacter, Optional Count As Integer = 1, Optional Extend As WdMovementType = WdMovementType.wdMove) As Integer
+            Return Move(Unit, Count, Extend, -1)
+        End Function
+
+        ''' <summary>
+        ''' With wdMove, a selection that is not collapsed first collapses to the side it moves
+        ''' towards, and that counts as one unit; with wdExtend only its end moves. Returns the
+        ''' units moved.
+        ''' </summary>
+        Private Function Move(unit As WdUnits, count As Integer, extend As WdMovementType, direction As Integer) As Integer
+            Dim moved As Integer = 0
+            If extend = WdMovementType.wdMove AndAlso Start <> [End] Then
+                If direction > 0 Then Start = [End] Else [End] = Start
+                moved = 1
+            End If
+            Do While moved < count
+                Dim position As Integer = StepFrom([End], unit, direction)
+                If position = [End] Then Exit Do
+                [End] = position
+                If extend = WdMovementType.wdMove Then Start = position
+                moved += 1
+            Loop
+            Return moved
+        End Function
+
+        ''' <summary>
+        ''' One character, or one word: a word runs to the start of the next, a run of non-blank
+        ''' characters and the blanks after it; a paragraph mark is a word of its own.
+        ''' </summary>
+        Private Function StepFrom(position As Integer, unit As WdUnits, direction As Integer) As Integer
+            Dim text As String = Document.Text
+            If unit = WdUnits.wdCharacter Then Return Math.Min(Math.Max(position + direction, 0), text.Length)
+            If direction > 0 Then
+                If position < text.Length AndAlso text(position) = ControlChars.Cr Then Return position + 1
+                Do While position < text.Length AndAlso text(position) <> " "c AndAlso text(position) <> ControlChars.Cr
+                    position += 1
+                Loop
+                Do While position < text.Length AndAlso text(position) = " "c
+                    position += 1
+                Loop
+            Else
+                If position > 0 AndAlso text(position - 1) = ControlChars.Cr Then Return position - 1
+                Do While position > 0 AndAlso text(position - 1) = " "c
+                    position -= 1
+                Loop
+                Do While position > 0 AndAlso text(position - 1) <> " "c AndAlso text(position - 1) <> ControlChars.Cr
+                    position -= 1
+                Loop
+            End If
+            Return position
+        End Function
+    End Class
+
+    ''' <summary>One per selection; keeps what was set.</summary>
+    Public Class Find
+        Private ReadOnly selection As Selection
+        Public Text As String = ""
+        Public ReadOnly Replacement As New Replacement
+        Public Forward As Boolean = True
+        Public Wrap As WdFindWrap
+        Public Format As Boolean
+        Public MatchCase, MatchWholeWord, MatchKashida, MatchDiacritics, MatchAlefHamza, MatchControl, MatchWildcards, MatchSoundsLike, MatchAllWordForms As Boolean
+        Public ParagraphFormat As New ParagraphFormat
+
+        Friend Sub New(selection As Selection)
+            Me.selection = selection
+        End Sub
+
+        ''' <summary>Forgets the paragraph criteria.</summary>
+        Public Sub ClearFormatting()
+            ParagraphFormat = New ParagraphFormat
+        End Sub
+
+        ''' <summary>
+        ''' With Format on and no Text: from the selection's end forward, the next stretch of
+        ''' consecutive paragraphs that meet every criterion, from the later of the selection's end
+        ''' and the stretch's start to the stretch's end, becomes the selection. None before the
+        ''' end returns False.
+        ''' </summary>
+        Public Function Execute() As Boolean
+            Dim paragraphs As List(Of Paragraph) = selection.Document.Paragraphs
+            For first As Integer = Math.Max(Document.CountStartingBy(paragraphs, selection.End) - 1, 0) To paragraphs.Count - 1
+                If paragraphs(first).End > selection.End AndAlso ParagraphFormat.Fits(paragraphs(first)) Then
+                    Dim last As Integer = first
+                    Do While last + 1 < paragraphs.Count AndAlso ParagraphFormat.Fits(paragraphs(last + 1))
+                        last += 1
+                    Loop
+                    selection.Start = Math.Max(selection.End, paragraphs(first).Start)
+                    selection.End = paragraphs(last).End
+                    Return True
+                End If
+            Next
+            Return False
+        End Function
+    End Class
+
+    Public Class Replacement
+        Public Text As String = ""
+    End Class
+
+    ''' <summary>The paragraph criteria of a Find; Nothing where none was set since ClearFormatting.</summary>
+    Public Class ParagraphFormat
+        Public SpaceBeforeAuto, SpaceAfterAuto As Boolean?
+        Public OutlineLevel As WdOutlineLevel?
+
+        Friend Function Fits(paragraph As Paragraph) As Boolean
+            Return SpaceBeforeAuto.GetValueOrDefault(paragraph.SpaceBeforeAuto) = paragraph.SpaceBeforeAuto AndAlso
+                SpaceAfterAuto.GetValueOrDefault(paragraph.SpaceAfterAuto) = paragraph.SpaceAfterAuto AndAlso
+                OutlineLevel.GetValueOrDefault(paragraph.OutlineLevel) = paragraph.OutlineLevel
+        End Function
+    End Class
+End Namespace
