@@ -10,6 +10,7 @@ Namespace Word
     Public Class Application
         Public ReadOnly Documents As New Documents(Me)
         Public ActiveDocument As Document
+        Public ReadOnly ActiveWindow As New Window
 
         Public ReadOnly Property Selection As Selection
             Get
@@ -35,6 +36,15 @@ Namespace Word
         End Function
     End Class
 
+    Public Class Window
+        Public ReadOnly View As New View
+    End Class
+
+    ''' <summary>The view type can be set; with no window here it changes nothing else.</summary>
+    Public Class View
+        Public Type As WdViewType
+    End Class
+
     Public Class Range
         Public Start, [End] As Integer
     End Class
@@ -52,6 +62,8 @@ Namespace Word
         Private ReadOnly html As New HtmlDocument
         Friend ReadOnly Text As String
         Friend ReadOnly Paragraphs As New List(Of Paragraph)
+        ''' <summary>Each td/th in document order, over the paragraphs it holds.</summary>
+        Friend ReadOnly Cells As New List(Of Range)
         Public ReadOnly Bookmarks As New Bookmarks
         Public ReadOnly Selection As Selection
 
@@ -59,6 +71,7 @@ Namespace Word
             html.Load(fileName)
             Dim body As HtmlNode = If(html.DocumentNode.SelectSingleNode("//body"), html.DocumentNode)
             Dim content As New StringBuilder
+            Dim lastCell As HtmlNode = Nothing
             For Each node As HtmlNode In body.Descendants().Where(Function(n) blocks.Contains(n.Name) AndAlso Not n.Descendants().Any(Function(d) blocks.Contains(d.Name)))
                 Dim style As String = node.GetAttributeValue("style", "").Replace(" ", "")
                 Dim paragraph As New Paragraph With {
@@ -70,6 +83,15 @@ Namespace Word
                 content.Append(Regex.Replace(HtmlEntity.DeEntitize(node.InnerText), "\s+", " ").Trim()).Append(ControlChars.Cr)
                 paragraph.End = content.Length
                 Paragraphs.Add(paragraph)
+
+                Dim cell As HtmlNode = node.AncestorsAndSelf().FirstOrDefault(Function(n) n.Name = "td" OrElse n.Name = "th")
+                If cell Is Nothing Then
+                ElseIf cell Is lastCell Then
+                    Cells(Cells.Count - 1).End = paragraph.End
+                Else
+                    Cells.Add(New Range With {.Start = paragraph.Start, .End = paragraph.End})
+                    lastCell = cell
+                End If
             Next
             Text = content.ToString()
             Selection = New Selection(Me)
@@ -121,6 +143,7 @@ Namespace Word
         wdWord = 2
         wdLine = 5
         wdStory = 6
+        wdCell = 12
     End Enum
 
     Public Enum WdMovementType
@@ -145,5 +168,9 @@ Namespace Word
         wdOutlineLevel8 = 8
         wdOutlineLevel9 = 9
         wdOutlineLevelBodyText = 10
+    End Enum
+
+    Public Enum WdViewType
+        wdWebView = 6
     End Enum
 End Namespace

@@ -61,6 +61,7 @@ Namespace Word
         ''' units moved.
         ''' </summary>
         Private Function Move(unit As WdUnits, count As Integer, extend As WdMovementType, direction As Integer) As Integer
+            If unit = WdUnits.wdCell Then Return MoveCell(count, direction)
             Dim moved As Integer = 0
             If extend = WdMovementType.wdMove AndAlso Start <> [End] Then
                 If direction > 0 Then Start = [End] Else [End] = Start
@@ -74,6 +75,23 @@ Namespace Word
                 moved += 1
             Loop
             Return moved
+        End Function
+
+        ''' <summary>
+        ''' Selects the whole text of the next or previous cell, without its paragraph mark: from a
+        ''' selection inside a cell, the one after or before that cell.
+        ''' </summary>
+        Private Function MoveCell(count As Integer, direction As Integer) As Integer
+            Dim cells As List(Of Range) = Document.Cells
+            For moved As Integer = 0 To count - 1
+                ' The last cell that starts at or before the selection's start holds it, or lies before it.
+                Dim index As Integer = Document.CountStartingBy(cells, Start)
+                If direction < 0 Then index -= If(index > 0 AndAlso cells(index - 1).End > Start, 2, 1)
+                If index < 0 OrElse index >= cells.Count Then Return moved
+                Start = cells(index).Start
+                [End] = cells(index).End - 1
+            Next
+            Return count
         End Function
 
         ''' <summary>
@@ -128,10 +146,22 @@ Namespace Word
         ''' With Format on and no Text: from the selection's end forward, the next stretch of
         ''' consecutive paragraphs that meet every criterion, from the later of the selection's end
         ''' and the stretch's start to the stretch's end, becomes the selection. None before the
-        ''' end returns False.
+        ''' end returns False. Otherwise the next occurrence of Text after the selection's end, with
+        ''' wdFindContinue from the start when none is left before the end, becomes the selection.
         ''' </summary>
         Public Function Execute() As Boolean
-            Dim paragraphs As List(Of Paragraph) = selection.Document.Paragraphs
+            Dim document As Document = selection.Document
+            If Format AndAlso Text = "" Then Return FindParagraphs(document.Paragraphs)
+            Dim comparison As StringComparison = If(MatchCase, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)
+            Dim found As Integer = document.Text.IndexOf(Text, selection.End, comparison)
+            If found < 0 AndAlso Wrap = WdFindWrap.wdFindContinue Then found = document.Text.IndexOf(Text, comparison)
+            If found < 0 Then Return False
+            selection.Start = found
+            selection.End = found + Text.Length
+            Return True
+        End Function
+
+        Private Function FindParagraphs(paragraphs As List(Of Paragraph)) As Boolean
             For first As Integer = Math.Max(Document.CountStartingBy(paragraphs, selection.End) - 1, 0) To paragraphs.Count - 1
                 If paragraphs(first).End > selection.End AndAlso ParagraphFormat.Fits(paragraphs(first)) Then
                     Dim last As Integer = first
