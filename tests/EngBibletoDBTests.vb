@@ -2,6 +2,7 @@ Imports System.IO
 Imports Mono.Data.Sqlite
 Imports Xunit
 
+' The tests change the current folder and show forms, so they run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
