@@ -2,6 +2,9 @@ Imports System.IO
 Imports Xunit
 
 Public Class TaryagLinksTests
+    ''' <summary>The code page of Word's Hebrew web pages.</summary>
+    Private Shared ReadOnly hebrew As Text.Encoding = Text.Encoding.GetEncoding(1255)
+
     ''' <summary>A Hebrew numeral as the document writes it: 15 and 16 as טו and טז.</summary>
     Private Shared Function Numeral(n As Integer) As String
         Dim text As String = If(n >= 400, "ת", "") & {"", "ק", "ר", "ש"}((n Mod 400) \ 100)
@@ -12,15 +15,15 @@ Public Class TaryagLinksTests
     End Function
 
     ''' <summary>
-    ''' Runs the form in a new folder on a TM.htm of a title, then body paragraphs between headings:
-    ''' one beginning with חטא, then the numerals 1 to 613 but the one left out, then the repeated
-    ''' one. Returns the folder.
+    ''' Runs the form in a new folder on a TM.htm in Word's Hebrew code page: a title, then body
+    ''' paragraphs between headings, one beginning with חטא, then the numerals 1 to 613 but the one
+    ''' left out, then the repeated one. Returns the folder.
     ''' </summary>
     Private Shared Function Run(leftOut As Integer, repeated As Integer) As String
         Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
         Dim numbers As IEnumerable(Of Integer) = Enumerable.Range(1, 613).Where(Function(n) n <> leftOut).Concat(Enumerable.Repeat(repeated, If(repeated > 0, 1, 0)))
-        File.WriteAllText(Path.Combine(folder, "TM.htm"), "<html><head><meta charset=""utf-8""></head><body><h1>תרי""ג מצוות</h1><p>חטא  ותשובה</p>" &
-            String.Concat(numbers.Select(Function(n) "<h2>מצוה</h2><p>" & Numeral(n) & " מצות עשה</p>")) & "</body></html>")
+        File.WriteAllText(Path.Combine(folder, "TM.htm"), "<html><head><meta http-equiv=""Content-Type"" content=""text/html; charset=windows-1255""></head><body><h1>תרי""ג מצוות</h1><p>חטא  ותשובה</p>" &
+            String.Concat(numbers.Select(Function(n) "<h2>מצוה</h2><p>" & Numeral(n) & " מצות עשה</p>")) & "</body></html>", hebrew)
         Environment.CurrentDirectory = folder
         Using form As New Taryag_links.Taryag_links()
             form.Show()
@@ -30,7 +33,7 @@ Public Class TaryagLinksTests
 
     <Fact>
     Public Sub Shown_BookmarksEachNumeralAndSavesTM2()
-        Dim saved As String = File.ReadAllText(Path.Combine(Run(0, 0), "TM2.htm"))
+        Dim saved As String = File.ReadAllText(Path.Combine(Run(0, 0), "TM2.htm"), hebrew)
         For n As Integer = 1 To 613
             Assert.Contains("<a name=""Tryg_" & n & """></a>", saved)
             Assert.Contains("<a name=""" & Numeral(n) & """></a>", saved)

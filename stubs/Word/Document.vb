@@ -69,6 +69,10 @@ Namespace Word
 
         Friend Sub New(fileName As String)
             html.Load(fileName)
+            ' Word's web pages declare their code page (windows-1255 for Hebrew) in a meta tag.
+            If html.DeclaredEncoding IsNot Nothing AndAlso html.DeclaredEncoding.CodePage <> html.StreamEncoding.CodePage Then
+                html.Load(fileName, html.DeclaredEncoding)
+            End If
             Dim body As HtmlNode = If(html.DocumentNode.SelectSingleNode("//body"), html.DocumentNode)
             Dim content As New StringBuilder
             Dim lastCell As HtmlNode = Nothing
