@@ -41,7 +41,7 @@ Public Class EngBibletoDBTests
             Dim page As String = ""
             For Each head As String In heads
                 page &= "<h2>" & head & "</h2><table><tr><td class=""h"">v</td>" &
-                    "<td><b>1</b> In the {P}beginning" & vbTab & "  God</td><td>" & If(page = "" AndAlso file_n = 1, firstVerse2, "<b>2</b> And the earth;{S}") & "</td></tr></table>"
+                    "<td><b>1</b> In the {P}beginning" & vbLf & vbTab & "  God</td><td>" & If(page = "" AndAlso file_n = 1, firstVerse2, "<b>2</b> And the earth;{S}") & "</td></tr></table>"
             Next
             File.WriteAllText(Path.Combine(folder, "html/pt" & file_n.ToString("00") & ".htm"), "<html><body>" & page & "</body></html>")
         Next

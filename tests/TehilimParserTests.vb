@@ -41,8 +41,10 @@ Public Class TehilimParserTests
         Return "<tr>" & String.Concat(cells.Select(Function(cell) "<td><p>" & cell & "</p></td>")) & "</tr>"
     End Function
 
-    <Fact>
-    Public Sub Shown_WalksThePsalmsTableToTheEndMark()
+    <Theory>
+    <InlineData("x")>
+    <InlineData("")>
+    Public Sub Shown_WalksThePsalmsTableToTheEndMarkOrLastRow(endCell As String)
         Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Dim marks As String() = Enumerable.Range(0, 18).Select(Function(i) If(i Mod 3 = 0, "(", "")).ToArray()
         Directory.CreateDirectory(Path.Combine(folder, "Tehilim"))
@@ -50,7 +52,7 @@ Public Class TehilimParserTests
             "<tr>" & String.Concat(Enumerable.Repeat("<th>כותרת</th>", 22)) & "</tr>" &
             Row({"א", "א", "אשרי האיש"}.Concat(marks).Concat({"("}).ToArray()) &
             Row({"א", "ב", "כי אם בתורת"}.Concat(marks).Concat({""}).ToArray()) &
-            Row({"ב", "א", "למה רגשו"}.Concat(marks).Concat({"x"}).ToArray()) & "</table><table>" & Row("סוף") & "</table></body></html>")
+            Row({"ב", "א", "למה רגשו"}.Concat(marks).Concat({endCell}).ToArray()) & "</table><table>" & Row("סוף") & "</table></body></html>")
         Assert.Equal({"הפעולה הושלמה"}, ShowAnswering(folder))
     End Sub
 

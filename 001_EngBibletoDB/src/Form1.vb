@@ -53,13 +53,15 @@ Public Class Form1
             Skip_Empty_Lines()
             psalm_context_is_exist = True
           End If
-          If Regex.IsMatch(line, String.Format("^Psalm\s+{0}", chap_n)) Then
+          If Regex.IsMatch(line, String.Format("^Psalm\s+{0}", If(verse_n = 0, chap_n, chap_n + 1))) Then
             line = reader.ReadLine().Trim()
             psalm_context_is_exist = True
           End If
           If Regex.IsMatch(line, "^[^\d]") Then
+            ' Past the first psalm, chap_n still holds the previous one.
+            If psalm_context_is_exist And verse_n > 0 Then chap_n += 1
             verse_n = 1
-            Dim verse_txt As String = m.Groups("txt").Value
+            Dim verse_txt As String = line
             Save_verse(part_n, chap_n, verse_n, verse_txt)
             psalm_part_is_exist = 1
             Continue Do
@@ -264,7 +266,7 @@ Public Class Form1
           If vn.SelectSingleNode("./b").InnerText <> verse_n.ToString() Then
             Throw New Exception()
           End If
-          m = Regex.Match(vn.InnerText, verse_n.ToString() + "\s+(?<v>.+)$")
+          m = Regex.Match(vn.InnerText, verse_n.ToString() + "\s+(?<v>.+)$", RegexOptions.Singleline)
           If Not m.Success Then
             Throw New Exception()
           End If

@@ -116,9 +116,10 @@ Public Class Form1
             Dim nextParen As Object = obj.Text()
             Dim nextIsCheck As Boolean = False
 
-            ' The loop ends only when this cell's text is exactly "x". Otherwise the cursor steps
-            ' past it, so the next pass starts one cell further on.
-            If (nextParen = "x") Then
+            ' The loop ends when this cell's text is exactly "x", or in the table's last row, past
+            ' which moving right would add rows. Otherwise the cursor steps past it, so the next
+            ' pass starts one cell further on.
+            If (nextParen = "x") Or obj.Information(Word.WdInformation.wdEndOfRangeRowNumber) = obj.Information(Word.WdInformation.wdMaximumNumberOfRows) Then
                 done = True
             Else
                 nextIsCheck = parseCheckMark(nextParen)

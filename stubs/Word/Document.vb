@@ -49,6 +49,12 @@ Namespace Word
         Public Start, [End] As Integer
     End Class
 
+    ''' <summary>A td or th: its row in its table, counted from 1, and the table's row count.</summary>
+    Friend Class Cell
+        Inherits Range
+        Friend Row, Rows As Integer
+    End Class
+
     ''' <summary>A block element that holds no other, its text ending in a paragraph mark.</summary>
     Friend Class Paragraph
         Inherits Range
@@ -63,7 +69,7 @@ Namespace Word
         Friend ReadOnly Text As String
         Friend ReadOnly Paragraphs As New List(Of Paragraph)
         ''' <summary>Each td/th in document order, over the paragraphs it holds.</summary>
-        Friend ReadOnly Cells As New List(Of Range)
+        Friend ReadOnly Cells As New List(Of Cell)
         Public ReadOnly Bookmarks As New Bookmarks
         Public ReadOnly Selection As Selection
 
@@ -93,7 +99,8 @@ Namespace Word
                 ElseIf cell Is lastCell Then
                     Cells(Cells.Count - 1).End = paragraph.End
                 Else
-                    Cells.Add(New Range With {.Start = paragraph.Start, .End = paragraph.End})
+                    Dim rows As List(Of HtmlNode) = cell.Ancestors("table").First().Descendants("tr").ToList()
+                    Cells.Add(New Cell With {.Start = paragraph.Start, .End = paragraph.End, .Row = rows.IndexOf(cell.ParentNode) + 1, .Rows = rows.Count})
                     lastCell = cell
                 End If
             Next
@@ -172,6 +179,11 @@ Namespace Word
         wdOutlineLevel8 = 8
         wdOutlineLevel9 = 9
         wdOutlineLevelBodyText = 10
+    End Enum
+
+    Public Enum WdInformation
+        wdEndOfRangeRowNumber = 14
+        wdMaximumNumberOfRows = 15
     End Enum
 
     Public Enum WdViewType

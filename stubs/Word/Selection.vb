@@ -24,6 +24,18 @@ Namespace Word
             End Get
         End Property
 
+        ''' <summary>
+        ''' The row of the table cell that holds the selection's end, or that table's row count; -1
+        ''' outside a table.
+        ''' </summary>
+        Public ReadOnly Property Information(Type As WdInformation) As Object
+            Get
+                Dim index As Integer = Document.CountStartingBy(Document.Cells, [End]) - 1
+                If index < 0 OrElse Document.Cells(index).End <= [End] Then Return -1
+                Return If(Type = WdInformation.wdEndOfRangeRowNumber, Document.Cells(index).Row, Document.Cells(index).Rows)
+            End Get
+        End Property
+
         ''' <summary>With wdStory, collapses to the start.</summary>
         Public Sub HomeKey(Unit As WdUnits)
             Start = 0
@@ -82,7 +94,7 @@ Namespace Word
         ''' selection inside a cell, the one after or before that cell.
         ''' </summary>
         Private Function MoveCell(count As Integer, direction As Integer) As Integer
-            Dim cells As List(Of Range) = Document.Cells
+            Dim cells As List(Of Cell) = Document.Cells
             For moved As Integer = 0 To count - 1
                 ' The last cell that starts at or before the selection's start holds it, or lies before it.
                 Dim index As Integer = Document.CountStartingBy(cells, Start)
