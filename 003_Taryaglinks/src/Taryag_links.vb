@@ -23,7 +23,7 @@ Public Class Taryag_links
                                           , "פ", "פא", "פב", "פג", "פד", "פה", "פו", "פז", "פח", "פט", "צ", "צא", "צב", "צג", "צד", "צה", "צו", "צז", "צח", "צט"}
     Dim heb_numbers_hash As New Hashtable
     Dim heb_hundreds_array() As String = {"ק", "ר", "ש", "ת"}
-    Dim heb_hundreds_hash As New hashtable()
+    Dim heb_hundreds_hash As New Hashtable()
     Dim Selection As Word.Selection
     Private taryag_hash As New Hashtable
     Private Sub Init_heb_numbers_array()
@@ -36,31 +36,31 @@ Public Class Taryag_links
     End Sub
 
     Public Function get_Taryag(ByVal taryag As String) As Integer
-        Dim taryag_number_per_word As New Integer
-        Dim word9length As New Integer
-        Dim i As New Integer
-        word9length = 1
+        Dim taryag_number_per_word As Integer
+        Dim suffix_length As Integer
+        Dim i As Integer
+        suffix_length = 1
         Do
             ' Grows a suffix of the numeral while it is still a known 1 to 99 value. For "תריג",
             ' "ג" and "יג" match and "ריג" does not.
-            If Not heb_numbers_hash.Contains(CStr(taryag.Substring(taryag.Length - word9length, word9length))) Then
+            If Not heb_numbers_hash.Contains(taryag.Substring(taryag.Length - suffix_length, suffix_length)) Then
                 Exit Do
             Else
-                word9length += 1
+                suffix_length += 1
                 ' Every suffix up to the whole string matched, so the numeral has no hundreds
                 ' letters.
-                If word9length - 1 = taryag.Length Then
+                If suffix_length - 1 = taryag.Length Then
                     Return CInt(heb_numbers_hash.Item(taryag))
                 End If
             End If
         Loop
        
-        word9length -= 1
+        suffix_length -= 1
         ' The longest matching suffix gives the tens and units: "יג" is 13.
-        taryag_number_per_word = CInt(heb_numbers_hash.Item(taryag.Substring(taryag.Length - word9length, word9length)))
-        If word9length <> taryag.Length Then
+        taryag_number_per_word = CInt(heb_numbers_hash.Item(taryag.Substring(taryag.Length - suffix_length, suffix_length)))
+        If suffix_length <> taryag.Length Then
             ' Each remaining leading letter adds its hundreds: ת 400 plus ר 200 gives 613.
-            For i = 0 To taryag.Length - word9length - 1
+            For i = 0 To taryag.Length - suffix_length - 1
                 taryag_number_per_word += heb_hundreds_hash.Item(taryag.Substring(i, 1))
                 If i = taryag.Length Then Return taryag_number_per_word
             Next
@@ -69,7 +69,7 @@ Public Class Taryag_links
         Return taryag_number_per_word
     End Function
 
-    Private Sub Taryag_links_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+    Private Sub Taryag_links_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
 
         WinWordControl1.LoadDocument(Environment.CurrentDirectory & "\TM.htm")
         Selection = WinWordControl1.wd.Selection
@@ -80,8 +80,8 @@ Public Class Taryag_links
         ' The scan starts on the second line, so a heading on the first line is never read.
         Selection.MoveDown(Word.WdUnits.wdLine, 1)
 
-        Dim bln1 As Boolean
-        Dim bln2 As Boolean
+        Dim first_found As Boolean
+        Dim second_found As Boolean
         Dim taryag As String
         Dim Taryag_number As Integer
         Do
@@ -109,12 +109,12 @@ Public Class Taryag_links
                 .MatchSoundsLike = False
                 .MatchAllWordForms = False
             End With
-            bln1 = Selection.Find.Execute()
+            first_found = Selection.Find.Execute()
 
             With Selection.Find
-                bln2 = .Execute()
+                second_found = .Execute()
             End With
-            If Not bln1 Or Not bln2 Then Exit Do
+            If Not first_found Or Not second_found Then Exit Do
             ' Extends from just before the match to the end of the word, then drops the trailing
             ' character so only the numeral is kept.
             Selection.MoveLeft(Word.WdUnits.wdCharacter, 1)
@@ -128,7 +128,7 @@ Public Class Taryag_links
                 Taryag_number = get_Taryag(taryag)
                 With WinWordControl1.wd.ActiveDocument.Bookmarks
                     .Add("Tryg_" & Taryag_number, Selection.Range)
-                    .Add("" & taryag, Selection.Range)
+                    .Add(taryag, Selection.Range)
                 End With
                 ' Hashtable.Add throws on a repeated number, so a duplicate heading stops the run.
                 taryag_hash.Add(Taryag_number, taryag)
