@@ -1,9 +1,8 @@
 Public Class Form1
     ''' <summary>
-    ''' This handles Shown rather than Activated, so parsing runs once, after the form and its Word
-    ''' control are first displayed.
+    ''' Parsing runs once, after the form and its Word control are first displayed.
     ''' </summary>
-    Private Sub Form1_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+    Private Sub Form1_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         ParseDocument()
     End Sub
 
@@ -12,7 +11,7 @@ Public Class Form1
     Private Sub ParseDocument()
         Dim document As String
 
-        document = Environment.CurrentDirectory & "\..\..\..\Tehilim\" & "" & "" & "" & "" & "תהילים" & ".doc"
+        document = Environment.CurrentDirectory & "\..\..\..\Tehilim\תהילים.doc"
 
         Dim obj As Object
 
