@@ -6,7 +6,7 @@ Imports HtmlAgilityPack
 Public Class Form1
   ''' <summary>
   ''' Field initialiser: constructing the form opens this file, so it must exist even though only
-  ''' Unused reads from it.
+  ''' ImportHolyBibleText reads from it.
   ''' </summary>
   Dim reader As StreamReader = New StreamReader("D:\Projects\PRIBETRO\WordLesson\$docs\holybible.txt")
   Dim line As String = Nothing
@@ -19,7 +19,7 @@ Public Class Form1
   ''' is dropped. Then each book is its name, "chapter:verse text" lines and an "End of
   ''' &lt;name&gt;" line.
   ''' </summary>
-  Private Sub Unused(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub ImportHolyBibleText(ByVal sender As Object, ByVal e As EventArgs)
     Dim lines As New List(Of String)()
     Do
       line = reader.ReadLine().Trim()
@@ -61,8 +61,7 @@ Public Class Form1
             ' Past the first psalm, chap_n still holds the previous one.
             If psalm_context_is_exist And verse_n > 0 Then chap_n += 1
             verse_n = 1
-            Dim verse_txt As String = line
-            Save_verse(part_n, chap_n, verse_n, verse_txt)
+            Save_verse(part_n, chap_n, verse_n, line)
             psalm_part_is_exist = 1
             Continue Do
           ElseIf psalm_context_is_exist Then
@@ -155,11 +154,11 @@ Public Class Form1
       Dim doc As New HtmlDocument()
       Dim file_name As String = file_n.ToString("00")
       doc.LoadHtml(My.Computer.FileSystem.ReadAllText(String.Format("html/pt{0}.htm", file_name)))
-      Dim books As HtmlNodeCollection = doc.DocumentNode.SelectNodes("//h2")
+      Dim heads As HtmlNodeCollection = doc.DocumentNode.SelectNodes("//h2")
 
-      For book_n As Integer = 1 To books.Count
-        Dim head As HtmlNode = books(book_n - 1)
-        Dim chap_n As Integer = book_n
+      For head_n As Integer = 1 To heads.Count
+        Dim head As HtmlNode = heads(head_n - 1)
+        Dim chap_n As Integer = head_n
 
         m = Regex.Match(head.InnerText, "(?<book_part>[12EN])\s+Chapter\s+(?<chap_n>\d+)")
         Dim file_name_ As String = file_name
@@ -271,7 +270,7 @@ Public Class Form1
             Throw New Exception()
           End If
 
-          Dim verse_txt As Object = m.Groups("v").Value
+          Dim verse_txt As String = m.Groups("v").Value
 
           verse_txt = Regex.Replace(verse_txt, "{[A-Z]}", "")
           verse_txt = Regex.Replace(verse_txt, "[\s ]+", " ").Trim()
