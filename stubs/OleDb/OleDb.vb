@@ -1,4 +1,4 @@
-' Stand-in for the Jet OLE DB provider, which Mono does not have: only what 001's Form1 calls.
+' Stand-in for the Jet OLE DB provider, which Mono does not have: only what EngBibletoDB's Form1 calls.
 ' Open takes Data Source from the connection string and opens that file as an SQLite database
 ' through Mono.Data.Sqlite.
 Imports System.Text.RegularExpressions
